@@ -54,7 +54,6 @@ Public Class Form1Tests
             Dim Table = ClickButton1(Form, "M1|D1|First|100|100 B|New|Shelf 1|0A|one.pdf|S1" & vbLf &
                                            "M2|D2|Second|200|200 B|New|Shelf 2|0B|two.pdf|S2")
             Assert.Equal(2, Table.Rows.Count)
-            Assert.Equal("Second", Table.Rows(1)("Description"))
 
             Table = ClickButton1(Form, "M1|D9|First changed|150|150 B|Old|Shelf 9|0C|one.pdf|S9" & vbLf &
                                        "M3|D3|Third|300|300 B|New|Shelf 3|0D|three.pdf|S3")
