@@ -8,7 +8,7 @@ Public Class Form1
         If Not System.IO.File.Exists("C:\RefLib.accdb") Then
             System.IO.File.Copy("C:\Database1.accdb", "C:\RefLib.accdb")
         End If
-        Import.RunWorkerAsync()
+        If Not Import.IsBusy Then Import.RunWorkerAsync()
     End Sub
     Private Sub Import_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles Import.DoWork
 
@@ -56,7 +56,7 @@ Public Class Form1
     End Sub
 
     Private Sub Import_RunWorkerCompleted(sender As System.Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Import.RunWorkerCompleted
-        MessageBox.Show("Finished")
+        MessageBox.Show(If(e.Error Is Nothing, "Finished", e.Error.Message))
     End Sub
 
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load

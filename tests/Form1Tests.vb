@@ -15,27 +15,27 @@ Public Class Form1Tests
         Assert.IsType(Of Form1)(Opened)
     End Sub
 
-    ' Records the worker's outcome in place of RunWorkerCompleted, whose "Finished" box would block.
-    Private Class RecordingWorker
-        Inherits BackgroundWorker
-        Public Done As Boolean
-        Public [Error] As Exception
-
-        Protected Overrides Sub OnRunWorkerCompleted(e As RunWorkerCompletedEventArgs)
-            [Error] = e.Error
-            Done = True
-        End Sub
-    End Class
-
-    Private Shared Function ClickButton1(Form As Form1, Lines As String) As DataTable
-        File.WriteAllText("C:\reflib.txt", Lines)
-        Dim Worker As New RecordingWorker
-        Form.Import = Worker
-        CType(Form.Controls("Button1"), Button).PerformClick()
-        While Not Worker.Done
-            Application.DoEvents()
-        End While
-        Assert.Null(Worker.Error)
+    ' Clicks Button1 twice, the second time while the import is busy, then reads and closes the box
+    ' that RunWorkerCompleted shows. Mono's MessageBox keeps its text in the field msgbox_text.
+    Private Shared Function ClickButton1(Form As Form1, Lines As String, Optional Expected As String = "Finished") As DataTable
+        If Lines Is Nothing Then File.Delete("C:\reflib.txt") Else File.WriteAllText("C:\reflib.txt", Lines)
+        Dim Message As String = Nothing
+        Using Closer As New Timer With {.Interval = 100}
+            AddHandler Closer.Tick, Sub()
+                                        Dim Box = Application.OpenForms(Application.OpenForms.Count - 1)
+                                        If Box Is Form Then Return
+                                        Message = Box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box)
+                                        Box.Close()
+                                    End Sub
+            Closer.Start()
+            Dim Button1 = CType(Form.Controls("Button1"), Button)
+            Button1.PerformClick()
+            Button1.PerformClick()
+            While Message Is Nothing
+                Application.DoEvents()
+            End While
+        End Using
+        Assert.Contains(Expected, Message)
         Dim Table As New DataTable
         Using Connection As New OleDbConnection("Data Source=C:\RefLib.accdb"),
               Adapter As New OleDbDataAdapter("SELECT * FROM AssistDB ORDER BY FileName", Connection)
@@ -54,6 +54,7 @@ Public Class Form1Tests
             Dim Table = ClickButton1(Form, "M1|D1|First|100|100 B|New|Shelf 1|0A|one.pdf|S1" & vbLf &
                                            "M2|D2|Second|200|200 B|New|Shelf 2|0B|two.pdf|S2")
             Assert.Equal(2, Table.Rows.Count)
+            Assert.Equal(2, ClickButton1(Form, Nothing, "reflib.txt").Rows.Count)
 
             Table = ClickButton1(Form, "M1|D9|First changed|150|150 B|Old|Shelf 9|0C|one.pdf|S9" & vbLf &
                                        "M3|D3|Third|300|300 B|New|Shelf 3|0D|three.pdf|S3")
