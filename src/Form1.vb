@@ -11,10 +11,6 @@ Public Class Form1
         If Not Import.IsBusy Then Import.RunWorkerAsync()
     End Sub
     Private Sub Import_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles Import.DoWork
-
-        Dim worker As BackgroundWorker = DirectCast(sender, BackgroundWorker)
-
-
         Using Connection As New OleDbConnection(ConnectionString), _
               Adapter As New OleDbDataAdapter(SelectStateMent, Connection), _
               InsertCommand As New OleDbCommand(InsertStatement, Connection), _
