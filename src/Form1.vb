@@ -38,12 +38,10 @@ Public Class Form1
 
             Using Parser As New TextFieldParser(FilePath)
                 Parser.SetDelimiters("|")
-                Dim Row As String()
                 While Not Parser.EndOfData
-                    Row = Parser.ReadFields()
                     ' Fields map to columns by position, so each file line must follow the table's
                     ' column order.
-                    Table.LoadDataRow(DirectCast(Row, Object()), False)
+                    Table.LoadDataRow(Parser.ReadFields(), False)
                 End While
             End Using
 
