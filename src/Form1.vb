@@ -12,7 +12,7 @@ Public Class Form1
     End Sub
     Private Sub Import_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles Import.DoWork
         Using Connection As New OleDbConnection(ConnectionString), _
-              Adapter As New OleDbDataAdapter(SelectStateMent, Connection), _
+              Adapter As New OleDbDataAdapter(SelectStatement, Connection), _
               InsertCommand As New OleDbCommand(InsertStatement, Connection), _
               UpdateCommand As New OleDbCommand(UpdateStatement, Connection)
 

@@ -1,5 +1,5 @@
 Module Module1
-    Public SelectStateMent As String = "SELECT * FROM AssistDB"
+    Public SelectStatement As String = "SELECT * FROM AssistDB"
     ''' <summary>
     ''' The last ? is the WHERE key, bound to the extra original-version parameter.
     ''' </summary>
